@@ -28,7 +28,7 @@ Public Class File_Microsoft_Word
         ' one, and its EntryId is used instead.
         If intChildId = -1 Then
             'if not found, create it now
-            Dim objParser As New WordParser(PortalId, StorageProvider.Instance(PortalId).RetrieveFile(RequestedEntry), PortalSettings.HomeDirectoryMapPath, RequestedEntry, strAbsoluteUri, False)
+            Dim objParser As New WordParser(PortalId, StorageProvider.Instance(PortalId).RetrieveFile(RequestedEntry), PortalSettings.HomeDirectoryMapPath, EntriesController.GetEntry(PortalId, RequestedEntry.EntryId), strAbsoluteUri, False)
             intChildId = objParser.EntryId
         End If
 

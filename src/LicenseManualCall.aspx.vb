@@ -18,21 +18,21 @@ Public Partial Class LicenseManualCall
   ''' A new page instance is built for every request, so this field starts empty on each postback
   ''' and holds nothing between clicks.
   ''' </summary>
-  Private _license As License = Nothing
+  Private _license As Licensing.License = Nothing
   Private _tabId As Integer = -1
 
 #End Region
 
 #Region " Properties "
 
-  Public Property License() As License
+  Public Property License() As Licensing.License
     Get
       If _license Is Nothing Then
-        _license = New License()
+        _license = New Licensing.License()
       End If
       Return _license
     End Get
-    Set(ByVal value As License)
+    Set(ByVal value As Licensing.License)
       _license = value
     End Set
   End Property

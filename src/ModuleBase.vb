@@ -47,7 +47,7 @@ Public MustInherit Class ModuleBase
 
     ' Notices are written only under the dispatch control, matched by its compiled ASP.NET type
     ' name.
-    If Me.GetType().ToString.ToLower = "asp.desktopmodules_welnovel_dmx_dispatch_ascx" Then
+    If Me.GetType().ToString.ToLower = "asp.desktopmodules_welnovel_dmx_addons_docview_dispatch_ascx" Then
       Dim License As Licensing.License = Licensing.LicenseController.GetCurrentLicense()
       ' Checked first, so a local unactivated site shows only the unlicensed notice.
       If License.IsLocalHost AndAlso Not License.Activated Then

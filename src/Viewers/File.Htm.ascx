@@ -1,0 +1,2 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="Welnovel.DNN.Modules.DMX.DocView.File_Htm" %>
+<div class="DocViewHtml"><asp:PlaceHolder ID="plhContents" runat="server" /></div>

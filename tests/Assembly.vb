@@ -1,0 +1,2 @@
+' Tests share the stand-ins' static database setting and the one running site.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
