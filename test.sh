@@ -3,7 +3,7 @@
 # (unit tests and HTTP tests against the site), then stops the site.
 set -euo pipefail
 cd "$(dirname "$0")"
-export PORT=${PORT:-8089} BUILD=build/test MONO_IOMAP=all
+export PORT=${PORT:-8089} BUILD=build/test MONO_IOMAP=all DOCVIEW_SITE=$PWD/build/test/site
 rm -rf "$BUILD"
 trap './start.sh --stop' EXIT
 ./start.sh --background

@@ -5,11 +5,18 @@ Imports System.Text.RegularExpressions
 ''' <summary>A browser of the running stand-in site (DOCVIEW_URL), signed in as a sample user or anonymous.</summary>
 Public Class Site
   Public Shared ReadOnly Url As String = If(Environment.GetEnvironmentVariable("DOCVIEW_URL"), "http://localhost:8089")
+  Public Shared ReadOnly Folder As String = If(Environment.GetEnvironmentVariable("DOCVIEW_SITE"), IO.Path.GetDirectoryName(TestDatabase.RepoFile("build/test/site/web.config")))
   Private ReadOnly client As New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer, .AllowAutoRedirect = False})
 
   Public Sub New(Optional user As String = Nothing)
     If user IsNot Nothing Then Fetch("/Login.aspx?user=" & user)
   End Sub
+
+  ''' <summary>Runs SQL on the site's database.</summary>
+  Public Shared Function Sql(query As String, ParamArray args As Object()) As Object
+    DotNetNuke.Data.SqliteHelper.ConnectionString = "Data Source=" & IO.Path.Combine(Folder, "App_Data", "site.db")
+    Return DotNetNuke.Data.SqliteHelper.ExecuteScalar(query, args)
+  End Function
 
   Public Function Fetch(path As String) As HttpResponseMessage
     Return client.GetAsync(Url & path).Result

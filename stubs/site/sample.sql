@@ -1,16 +1,16 @@
--- Sample data of the stand-in site: portal 0, its users, four tabs with a DocView module each,
+-- Sample data of the stand-in site: portal 0, its users, five tabs with a DocView module each,
 -- a collection tree with an entry of each viewer type, categories and grants.
 INSERT INTO Portals VALUES (0, 'Documents', 'Portals/0', 'localhost');
 INSERT INTO HostSettings VALUES ('GUID', '6f1c2a4e-0b7d-4c61-9e2f-3a5b8d9c0e11');
 INSERT INTO Users VALUES (1, 0, 'host', 'Host Account', 'host@example.test', 1, 1),
   (2, 0, 'admin', 'Portal Administrator', 'admin@example.test', 0, 1),
   (3, 0, 'user', 'Registered User', 'user@example.test', 0, 0);
-INSERT INTO Tabs VALUES (1, 0, 'Library'), (2, 0, 'Readme'), (3, 0, 'Library (Ajax)'), (4, 0, 'Library (document view)');
-INSERT INTO Modules VALUES (1, 1, 'Document Library', 0), (2, 2, 'Readme', 0), (3, 3, 'Document Library (Ajax)', 0), (4, 4, 'Document Library (ViewDoc)', 0);
+INSERT INTO Tabs VALUES (1, 0, 'Library'), (2, 0, 'Readme'), (3, 0, 'Library (Ajax)'), (4, 0, 'Library (document view)'), (5, 0, 'Scratch');
+INSERT INTO Modules VALUES (1, 1, 'Document Library', 0), (2, 2, 'Readme', 0), (3, 3, 'Document Library (Ajax)', 0), (4, 4, 'Document Library (ViewDoc)', 0), (5, 5, 'Scratch Library', 0);
 INSERT INTO ModuleControls VALUES ('', 'DesktopModules/Welnovel/DMX/Addons/DocView/Dispatch.ascx'),
   ('Settings', 'DesktopModules/Welnovel/DMX/Addons/DocView/Settings.ascx'),
   ('License', 'DesktopModules/Welnovel/DMX/Addons/DocView/License.ascx');
-INSERT INTO ModuleSettings VALUES (1, 'RootId', '1'), (2, 'RootId', '4'), (3, 'RootId', '1'), (4, 'RootId', '1'),
+INSERT INTO ModuleSettings VALUES (1, 'RootId', '1'), (2, 'RootId', '4'), (3, 'RootId', '1'), (4, 'RootId', '1'), (5, 'RootId', '1'),
   (3, 'ControlToLoad', 'welnovel/dmx/addons/docview/viewdocajax.ascx'), (4, 'ControlToLoad', 'welnovel/dmx/addons/docview/viewdoc.ascx');
 INSERT INTO DMX_Extensions VALUES (0, 'File.Text', 'txt;text', 0), (0, 'File.Xml', 'xml', 0), (0, 'File.Htm', 'htm;html', 0),
   (0, 'File.Microsoft_Word', 'docx;doc', 0), (0, 'File.Gif', 'gif', 0), (0, 'File.Jpg', 'jpg;jpeg', 0), (0, 'File.Png', 'png', 0),
