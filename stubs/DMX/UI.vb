@@ -104,7 +104,7 @@ Namespace Welnovel.DNN.Modules.DMX.UI
   Public Class PageBase
     Inherits DotNetNuke.Framework.PageBase
 
-    Public ReadOnly Property User As AccountConfig.DMXUser
+    Public Shadows ReadOnly Property User As AccountConfig.DMXUser
       Get
         Return AccountConfig.DMXUser.GetCurrentUser()
       End Get
