@@ -4,6 +4,7 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 export PORT=${PORT:-8089} BUILD=build/test MONO_IOMAP=all DOCVIEW_SITE=$PWD/build/test/site
+./start.sh --stop
 rm -rf "$BUILD"
 trap './start.sh --stop' EXIT
 ./start.sh --background

@@ -18,6 +18,17 @@ Public Class Site
     Return DotNetNuke.Data.SqliteHelper.ExecuteScalar(query, args)
   End Function
 
+  ''' <summary>Adds a text entry of its own (in Archive, entry 3) with a stored file, and returns its id.</summary>
+  Public Shared Function AddTextEntry(content As String) As Integer
+    Dim name As String = Guid.NewGuid.ToString("N") & ".txt"
+    IO.File.WriteAllText(IO.Path.Combine(Folder, "Portals", "0", "DMX", name), content)
+    Return CInt(Sql("INSERT INTO DMX_Entries (PortalId, CollectionId, Title, EntryType, OriginalFileName, StoredFileName) VALUES (0, 3, 'Scratch', 'File.Text', @p0, @p0); SELECT last_insert_rowid()", name))
+  End Function
+
+  Public Shared Sub ChangeTextEntry(id As Integer, content As String)
+    IO.File.WriteAllText(IO.Path.Combine(Folder, "Portals", "0", "DMX", CStr(Sql("SELECT StoredFileName FROM DMX_Entries WHERE EntryId=@p0", id))), content)
+  End Sub
+
   Public Function Fetch(path As String) As HttpResponseMessage
     Return client.GetAsync(Url & path).Result
   End Function

@@ -76,11 +76,11 @@ Public Class ViewTests
 
   <Fact>
   Public Sub CachedViewerServesAnonymousUntilAnEditorViews()
-    Dim file As String = IO.Path.Combine(Site.Folder, "Portals", "0", "DMX", "config.xml")
+    Dim id As Integer = Site.AddTextEntry("first text")
     Dim anonymous As New Site
-    Assert.Contains("&lt;config&gt;", anonymous.Html("/Default.aspx?tabid=4&EntryId=5"))
-    IO.File.WriteAllText(file, "<changed />")
-    Assert.Contains("&lt;config&gt;", anonymous.Html("/Default.aspx?tabid=4&EntryId=5"))
-    Assert.Contains("&lt;changed /&gt;", New Site("admin").Html("/Default.aspx?tabid=4&EntryId=5"))
+    Assert.Contains("first text", anonymous.Html("/Default.aspx?tabid=4&EntryId=" & id))
+    Site.ChangeTextEntry(id, "second text")
+    Assert.Contains("first text", anonymous.Html("/Default.aspx?tabid=4&EntryId=" & id))
+    Assert.Contains("second text", New Site("admin").Html("/Default.aspx?tabid=4&EntryId=" & id))
   End Sub
 End Class
