@@ -22,7 +22,7 @@ Public Class SettingsTests
     Dim admin As New Site("admin")
     Dim response As Net.Http.HttpResponseMessage = admin.Post(Form(5, 5), admin.Html(Form(5, 5)), {"__EVENTTARGET", "cmdUpdate"}, {"Settings$FileSelect", "2"},
       {"Settings$ddControlToLoad", "welnovel/dmx/addons/docview/viewdoc.ascx"}, {"Settings$txtCacheTime", "0"}, {"Settings$txtMaxWidth", "100"}, {"Settings$txtMaxHeight", "80"},
-      {"checker_p_Cat2", "on"}, {"checker_p_Cat3", "on"}, {"Settings$chkInclusive", ""}, {"Settings$chkShowAllFolders", ""})
+      {"checker_p_Cat2", "on"}, {"checker_p_Cat3", "on"}, {"Settings$chkInclusive", Nothing}, {"Settings$chkShowAllFolders", Nothing})
     Assert.Equal("/Default.aspx?tabid=5", response.Headers.Location.OriginalString)
     Assert.Equal(";2;3;", Site.Sql("SELECT SettingValue FROM ModuleSettings WHERE ModuleID=5 AND SettingName='Categories'"))
     Assert.Equal("False", Site.Sql("SELECT SettingValue FROM ModuleSettings WHERE ModuleID=5 AND SettingName='ShowAllFolders'"))

@@ -37,10 +37,10 @@ Public Class Site
     Return Fetch(path).Content.ReadAsStringAsync().Result
   End Function
 
-  ''' <summary>Posts the page's form as a browser would, with the given fields added or replaced.</summary>
+  ''' <summary>Posts the page's form as a browser would, with the given fields added, replaced or (Nothing) left out.</summary>
   Public Function Post(path As String, page As String, ParamArray fields As String()()) As HttpResponseMessage
     Dim values As List(Of KeyValuePair(Of String, String)) = FormFields(page).Where(Function(f) Not fields.Any(Function(g) g(0) = f.Key)).ToList()
-    values.AddRange(fields.Select(Function(f) New KeyValuePair(Of String, String)(f(0), f(1))))
+    values.AddRange(fields.Where(Function(f) f(1) IsNot Nothing).Select(Function(f) New KeyValuePair(Of String, String)(f(0), f(1))))
     Return client.PostAsync(Url & path, New FormUrlEncodedContent(values)).Result
   End Function
 

@@ -90,11 +90,12 @@ Namespace DotNetNuke.Framework
         container.Controls.Add(New LiteralControl("<h2 class=""Head"">" & HttpUtility.HtmlEncode(info.ModuleTitle) & "</h2>"))
         Dim actions As New PlaceHolder
         container.Controls.Add(actions)
+        Dim ctl As Control = Nothing
         Try
           If ctlKey.ToLower = "settings" AndAlso Not (user.IsAdmin Or user.IsSuperUser) Then Throw New UnauthorizedAccessException("Access denied")
           Dim src As Object = SqliteHelper.ExecuteScalar("SELECT ControlSrc FROM ModuleControls WHERE lower(ControlKey)=lower(@p0)", ctlKey)
           If src Is Nothing Then Throw New HttpException(404, "No module control " & ctlKey)
-          Dim ctl As Control = LoadControl("~/" & CStr(src))
+          ctl = LoadControl("~/" & CStr(src))
           ctl.ID = IO.Path.GetFileNameWithoutExtension(CStr(src))
           If TypeOf ctl Is PortalModuleBase Then CType(ctl, PortalModuleBase).ModuleConfiguration = info
           container.Controls.Add(ctl)
@@ -117,6 +118,7 @@ Namespace DotNetNuke.Framework
           End If
         Catch ex As Exception
           Services.Exceptions.Exceptions.LogException(ex)
+          If ctl IsNot Nothing Then container.Controls.Remove(ctl)
           container.Controls.Add(New LiteralControl("<div class=""NormalRed"">" & HttpUtility.HtmlEncode(ex.Message) & "</div>"))
         End Try
       Next
