@@ -32,6 +32,7 @@ Public Class DocViewController
     If Settings Is Nothing Then Settings = Common.ModuleSettings.GetModuleSettings(PortalSettings.PortalId, ModuleId)
     Dim id As Integer = Integer.Parse(NodeId.Substring(3))
     Dim children As New List(Of TreeViewNode)
+    Dim documents As New HashSet(Of TreeViewNode)
     Dim entries As DataTable
     If NodeId.StartsWith("ent") Then
       entries = DotNetNuke.Common.Globals.ConvertDataReaderToDataTable(Data.DataProvider.Instance().GetEntriesByPortal(PortalSettings.PortalId, User.UserID, False, -1, False, True, False, False, False, False, Threading.Thread.CurrentThread.CurrentUICulture.Name, Settings.WhereClause & id.ToString, ""))
@@ -47,14 +48,13 @@ Public Class DocViewController
     For Each row As DataRowView In entries.DefaultView
       Dim child As TreeViewNode = CreateNode("ent" & row("EntryId").ToString, CStr(row("Title")), NavigateURL(TabId, "", "EntryId=" & row("EntryId").ToString), "DMXTreeNode")
       child.ShowCheckBox = True
-      ' Documents listed under a category have no children to load.
-      If Not CBool(row("IsCollection")) Then child.ContentCallbackUrl = "-"
+      If Not CBool(row("IsCollection")) Then documents.Add(child)
       children.Add(child)
     Next
 
     For Each child As TreeViewNode In children
-      If child.ContentCallbackUrl = "-" Then
-        child.ContentCallbackUrl = ""
+      ' Documents listed under a category have no children to load.
+      If documents.Contains(child) Then
       ElseIf DestinationPath IsNot Nothing AndAlso DestinationPath.ContainsKey(child.ID) Then
         child.Expanded = True
         AddContentsToTreeNode(PortalSettings, TabId, ModuleId, Settings, User, IsInGodMode, child.ID, Nothing, child, DestinationPath)
