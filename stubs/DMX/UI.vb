@@ -279,7 +279,6 @@ Namespace Welnovel.DNN.Modules.DMX.Common
   ''' </summary>
   Public Class WebRequest
     Public Enum PostModeType
-      Post
       HiddenPost
     End Enum
 

@@ -90,9 +90,6 @@ End Namespace
 
 Namespace DotNetNuke.Security
   Public Enum SecurityAccessLevel
-    ControlPanel = -3
-    SkinObject = -2
-    Anonymous = -1
     View = 0
     Edit = 1
     Admin = 2
@@ -101,10 +98,7 @@ Namespace DotNetNuke.Security
 
   Public Class PortalSecurity
     Public Enum FilterFlag
-      MultiLine = 1
-      NoMarkup = 2
       NoScripting = 4
-      NoSQL = 8
     End Enum
 
     ''' <summary>NoScripting removes script and style blocks, event attributes and javascript: URLs.</summary>
@@ -121,20 +115,17 @@ End Namespace
 
 Namespace DotNetNuke.Entities.Modules.Actions
   Public Class ModuleAction
-    Public Property ID As Integer
     Public Property Title As String
-    Public Property Icon As String
     Public Property Url As String
     Public Property Secure As Security.SecurityAccessLevel
     Public Property Visible As Boolean
-    Public Property NewWindow As Boolean
   End Class
 
   Public Class ModuleActionCollection
     Inherits List(Of ModuleAction)
 
     Public Overloads Function Add(ID As Integer, Title As String, CmdName As String, CmdArg As String, Icon As String, Url As String, UseActionEvent As Boolean, Secure As Security.SecurityAccessLevel, Visible As Boolean, NewWindow As Boolean) As ModuleAction
-      Dim action As New ModuleAction With {.ID = ID, .Title = Title, .Icon = Icon, .Url = Url, .Secure = Secure, .Visible = Visible, .NewWindow = NewWindow}
+      Dim action As New ModuleAction With {.Title = Title, .Url = Url, .Secure = Secure, .Visible = Visible}
       Add(action)
       Return action
     End Function
@@ -149,7 +140,6 @@ Namespace DotNetNuke.Entities.Modules
   Public Class ModuleInfo
     Public Property ModuleID As Integer
     Public Property TabID As Integer
-    Public Property PortalID As Integer
     Public Property ModuleTitle As String
   End Class
 

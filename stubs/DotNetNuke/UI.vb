@@ -11,7 +11,6 @@ Namespace DotNetNuke.UI.Utilities
   Public Class ClientAPI
     Public Enum ClientNamespaceReferences
       dnn
-      dnn_dom
     End Enum
 
     Public Shared Function ClientAPIDisabled() As Boolean
@@ -83,7 +82,7 @@ Namespace DotNetNuke.Framework
       Dim user As UserInfo = UserController.GetCurrentUserInfo()
       Title = CStr(SqliteHelper.ExecuteScalar("SELECT TabName FROM Tabs WHERE TabID=@p0", tabId))
       For Each row As DataRow In SqliteHelper.ExecuteTable("SELECT ModuleID, ModuleTitle FROM Modules WHERE TabID=@p0 ORDER BY ViewOrder", tabId).Rows
-        Dim info As New ModuleInfo With {.ModuleID = CInt(row("ModuleID")), .TabID = tabId, .PortalID = PortalSettings.PortalId, .ModuleTitle = CStr(row("ModuleTitle"))}
+        Dim info As New ModuleInfo With {.ModuleID = CInt(row("ModuleID")), .TabID = tabId, .ModuleTitle = CStr(row("ModuleTitle"))}
         If ctlKey <> "" AndAlso mid <> info.ModuleID.ToString Then Continue For
         Dim container As New Panel With {.ID = "ctr" & info.ModuleID.ToString, .CssClass = "DNNContainer"}
         ContentPane.Controls.Add(container)
