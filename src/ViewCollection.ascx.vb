@@ -68,7 +68,7 @@ Public Class ViewCollection
             ' Leaves before the tree is built and before the loading templates are set, so an
             ' entry the user cannot view gets neither.
             If Not Query.RequestedEntry.CanView(UserId) Then Exit Sub
-            initTreeView(expandeds(0))
+            initTreeView("ent" & Query.RequestedEntry.EntryId.ToString)
             ' Display requested entry header
             Dim ctlHeaderPath As String = ResolveUrl("~/DesktopModules/Welnovel/DMX/Addons/DocView/Viewers/Header.ascx")
             Dim ctlHeader As ViewerBase = LoadControl(ctlHeaderPath)

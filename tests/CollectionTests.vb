@@ -15,13 +15,13 @@ Public Class CollectionTests
   End Sub
 
   <Fact>
-  Public Sub EntryIdSelectsItsCollectionAndShowsDetails()
+  Public Sub EntryIdSelectsItsNodeAndShowsDetails()
     Dim browser As New Site
     Dim collection As String = browser.Html(Tree & "&EntryId=3")
     Assert.Contains("<li data-id=""ent3"" class=""DMXTreeNode selected"">", collection)
     Assert.Matches("<h3>.*Archive</h3>", collection)
     Dim document As String = browser.Html(Tree & "&EntryId=10")
-    Assert.Contains("<li data-id=""ent2"" class=""DMXTreeNode selected"">", document)
+    Assert.Contains("<li data-id=""ent10"" class=""DMXTreeNode selected""><input type=""checkbox"" name=""checker_p_ent10"" /> <a class=""node""", document)
     Assert.Contains("value=""192|589|439|350|439|234|ent2|10""", document)
     Assert.Contains("<img src=""/DesktopModules/Welnovel/DMX/API/Entries/Download?PortalId=0&amp;EntryId=10""", document)
     Dim denied As String = browser.Html(Tree & "&EntryId=17")
@@ -48,15 +48,17 @@ Public Class CollectionTests
   End Sub
 
   <Fact>
-  Public Sub MailMeSendsOneMailListingTheChosenEntries()
+  Public Sub MailMeSendsOneMailListingTheChosenDocuments()
     Dim mail As String = IO.Path.Combine(Site.Folder, "App_Data", "Mail")
     Dim before As Integer = IO.Directory.GetFiles(mail).Length
-    Assert.Equal("<p>A mail listing the chosen documents was sent to user@example.test.</p>", New Site("user").Callback(Tree, "CommandWithFeedbackCallback", "mailme", "ent4;ent17"))
+    Assert.Equal("<p>A mail listing the chosen documents was sent to user@example.test.</p>", New Site("user").Callback(Tree, "CommandWithFeedbackCallback", "mailme", "ent2;ent17"))
     Dim sent As String() = IO.Directory.GetFiles(mail).OrderBy(Function(f) IO.File.GetLastWriteTime(f)).ToArray()
     Assert.Equal(before + 1, sent.Length)
     Dim text As String = IO.File.ReadAllText(sent.Last())
     Assert.Contains("To: user@example.test", text)
-    Assert.Contains("Readme: http://localhost", text)
+    Assert.Contains("Quarterly report: http://localhost", text)
+    Assert.DoesNotContain("Reports:", text)
+    Assert.DoesNotContain("Archive:", text)
     Assert.Contains("Private notes: http://localhost", text)
     Assert.Equal("<p>No e-mail address to send to.</p>", New Site().Callback(Tree, "CommandWithFeedbackCallback", "mailme", "ent4"))
   End Sub
@@ -77,7 +79,7 @@ Public Class CollectionTests
     Dim browser As New Site
     Dim collection As Net.Http.HttpResponseMessage = browser.Fetch(page & "ent2")
     Assert.Equal("text/xml", collection.Content.Headers.ContentType.MediaType)
-    Assert.Matches("^<TreeView><Node ID=""ent3"" Text=""Archive"" [^>]*/></TreeView>", collection.Content.ReadAsStringAsync().Result)
+    Assert.Matches("^<TreeView><Node ID=""ent3"" Text=""Archive"" [^>]*ContentCallbackUrl=[^>]*/><Node ID=""ent10"" Text=""Chart \(png\)"" Value=""10"" NavigateUrl=""[^""]*"" CssClass=""DMXTreeNode"" ShowCheckBox=""true"" />", collection.Content.ReadAsStringAsync().Result)
     Assert.Matches("^<TreeView><Node ID=""cat2"" Text=""Budgets"" [^>]*/><Node ID=""ent7"" Text=""Quarterly report"" [^>]*/><Node ID=""ent2"" Text=""Reports""", browser.Html(page & "cat1"))
     Assert.Equal("", browser.Html("/DesktopModules/Welnovel/DMX/Addons/DocView/GetTreeviewContents.aspx?NodeId=ent2").Trim)
   End Sub

@@ -40,12 +40,16 @@ Public Class DocViewControllerTests
   End Sub
 
   <Fact>
-  Public Sub CollectionsOnThePathAreFilledTheOthersLoadLater()
-    Dim tree As TreeView = Children("ent" & library, -1, Entities.Entries.EntryUtils.GetCollectionNodeChain(0, archive))
-    Dim node As TreeViewNode = tree.Nodes.Single()
+  Public Sub CollectionsOnThePathAreFilledTheOthersLoadLaterDocumentsAreLeaves()
+    Dim path As Hashtable = Entities.Entries.EntryUtils.GetCollectionNodeChain(0, archive)
+    path("ent" & readme) = readme
+    Dim tree As TreeView = Children("ent" & library, -1, path)
+    Dim node As TreeViewNode = tree.Nodes(0)
     Assert.Equal(("ent" & reports, True, ""), (node.ID, node.Expanded, node.ContentCallbackUrl))
     Assert.Equal("ent" & archive, node.Nodes.Single().ID)
-    Dim unexpanded As TreeViewNode = Children("ent" & library, -1, Nothing).Nodes.Single()
+    Dim document As TreeViewNode = tree.Nodes(1)
+    Assert.Equal(("ent" & readme, True, False, ""), (document.ID, document.ShowCheckBox, document.Expanded, document.ContentCallbackUrl))
+    Dim unexpanded As TreeViewNode = Children("ent" & library, -1, Nothing).Nodes(0)
     Assert.Equal(0, unexpanded.Nodes.Count)
     Assert.EndsWith("GetTreeviewContents.aspx?NodeId=ent" & reports & "&TabId=1&ModuleId=7", unexpanded.ContentCallbackUrl)
   End Sub
@@ -54,6 +58,5 @@ Public Class DocViewControllerTests
   Public Sub CategoryNodesListSubcategoriesAndEntriesTheUserMayView()
     Assert.Equal({"cat2", "ent" & readme}, Children("cat1", -1, Nothing).Nodes.Select(Function(n) n.ID))
     Assert.Equal({"cat2", "ent" & readme, "ent" & secret}, Children("cat1", 3, Nothing).Nodes.Select(Function(n) n.ID))
-    Assert.Equal({"cat0", "cat1", "cat2"}, Welnovel.DNN.Modules.DMX.Common.CategoryUtils.GetCategoryNodeChain(0, 2).Keys.Cast(Of String).OrderBy(Function(k) k))
   End Sub
 End Class

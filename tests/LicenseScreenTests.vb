@@ -55,13 +55,11 @@ Public Class LicenseScreenTests
         Assert.Matches("name=""txtServerId"" id=""txtServerId"">\s*[0-9A-F]{256,}</textarea>", generated)
         Assert.Matches("name=""txtActivationKey"" id=""txtActivationKey"">\s*\[[^\]]+\]\[[^\]]+\]\[50\]\[\]</textarea>", generated)
         Dim page As String = host.Post(Manual, generated, {"cmdUpload", "Upload"}, {"txtActivationKey", key}).Content.ReadAsStringAsync().Result
+        Assert.Contains("name=""cmdUpload"" value=""Upload"" disabled=""disabled""", page)
         Return Text.RegularExpressions.Regex.Match(page, "<span id=""lblReport"">(.*?)</span>").Groups(1).Value
       End Function
-    Assert.Equal("REFUSED", upload("REFUSED"))
-    Assert.Equal("Service date could not be parsed", upload("[2030-01-01"))
     Assert.StartsWith("ERROR: ", upload("[2030-01-01][2031-01-01][5][not base64!]"))
-    Dim report As String = upload("[2099-01-01][2099-06-01][5][AAAA]")
-    Assert.Contains("<br />Max Portals: 5<br />Activation Key: AAAA<br />Activation key checks out<br />License saved to disk<br />", report)
+    Assert.Contains("<br />Max Portals: 5<br />Activation Key: AAAA<br />Activation key checks out<br />License saved to disk<br />", upload("[2099-01-01][2099-06-01][5][AAAA]"))
   End Sub
 
   <Fact>

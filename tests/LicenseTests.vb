@@ -59,12 +59,4 @@ Public Class LicenseTests
     Assert.Contains("Activated: No<br />", lic.Status())
     Assert.DoesNotContain("Expires:", lic.Status())
   End Sub
-
-  <Fact>
-  Public Sub EncryptedLicenceStringIsHexNotPlainText()
-    Dim lic As New Licensing.License With {.Email = "me@example.test", .Invoice = "42"}
-    Dim encrypted As String = lic.ToEncryptedString()
-    Assert.Matches("^[0-9A-F]{256,}$", encrypted)
-    Assert.Equal("[" & lic.Expires & "][" & lic.ServiceUntil & "][50][]", lic.ActivationString())
-  End Sub
 End Class

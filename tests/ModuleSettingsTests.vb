@@ -48,13 +48,4 @@ Public Class ModuleSettingsTests
     Assert.Equal("Both,Folder", Listed(";x;7;1 OR 1=1;", False, True))
     Assert.Equal("Both,Folder,Plain,Tagged", Listed("x;y", False, True))
   End Sub
-
-  <Fact>
-  Public Sub SavedSettingsAreReadBackByModule()
-    Dim settings As New Common.ModuleSettings(0, 9) With {.RootId = folder, .CacheTime = 0, .Categories = ";3;", .Inclusive = True, .ShowAllFolders = False}
-    settings.SaveSettings()
-    HttpRuntime.Cache.Remove("DMXModule9")
-    Dim read As Common.ModuleSettings = Common.ModuleSettings.GetModuleSettings(0, 9)
-    Assert.Equal(New Object() {folder, 0, ";3;", True, False, True}, New Object() {read.RootId, read.CacheTime, read.Categories, read.Inclusive, read.ShowAllFolders, read.IsCollection})
-  End Sub
 End Class

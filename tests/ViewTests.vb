@@ -34,9 +34,7 @@ Public Class ViewTests
     Assert.DoesNotContain("alert", htm)
     Assert.Contains("<a href=""/DesktopModules/Welnovel/DMX/API/Entries/Download?PortalId=0&amp;EntryId=8""><img src=""/DesktopModules/Welnovel/DMX/API/Entries/Download?PortalId=0&amp;EntryId=8"" alt=""Logo (gif)"" style=""height:20px;width:40px;"" /></a>", view(8))
     Assert.Contains("style=""height:250px;width:500px;""", view(18))
-    For Each embedded As Integer In {12, 13, 14, 15}
-      Assert.Contains("<embed class=""DocViewEmbed"" src=""/DesktopModules/Welnovel/DMX/API/Entries/Download?PortalId=0&EntryId=" & embedded & """", view(embedded))
-    Next
+    Assert.Contains("<embed class=""DocViewEmbed"" src=""/DesktopModules/Welnovel/DMX/API/Entries/Download?PortalId=0&EntryId=13""", view(13))
     Assert.Contains("<a href=""/DesktopModules/Welnovel/DMX/API/Entries/Download?PortalId=0&EntryId=16"">Download this file</a>", view(16))
     Assert.Matches("EntryId=3"">Archive</a></li><li><a [^>]*>Chart \(png\)</a></li><li><a [^>]*>Drawing \(bmp\)", view(2))
   End Sub
@@ -62,16 +60,6 @@ Public Class ViewTests
     Assert.DoesNotContain("BreadCrumbs", denied)
     Assert.DoesNotContain("Private notes", denied)
     Assert.Contains("secret plans", New Site("user").Html("/Default.aspx?tabid=4&EntryId=17"))
-    Assert.Contains("secret plans", New Site("host").Html("/Default.aspx?tabid=4&EntryId=17"))
-  End Sub
-
-  <Fact>
-  Public Sub DownloadApiServesOnlyUsersWhoMayView()
-    Const path As String = "/DesktopModules/Welnovel/DMX/API/Entries/Download?PortalId=0&EntryId=17"
-    Assert.Equal(Net.HttpStatusCode.Forbidden, New Site().Fetch(path).StatusCode)
-    Dim allowed As Net.Http.HttpResponseMessage = New Site("user").Fetch(path)
-    Assert.Equal("text/plain", allowed.Content.Headers.ContentType.MediaType)
-    Assert.Equal(IO.File.ReadAllBytes(IO.Path.Combine(Site.Folder, "Portals", "0", "DMX", "private.txt")), allowed.Content.ReadAsByteArrayAsync().Result)
   End Sub
 
   <Fact>

@@ -109,8 +109,9 @@ Namespace Welnovel.DNN.Modules.DMX.Entities.Entries
     End Function
 
     ''' <summary>
-    ''' Mails the entries listed in Nodes ("ent5;ent9", other ids skipped) that the recipient may
-    ''' view, with their download links. Returns "" when sent.
+    ''' Mails the documents listed in Nodes ("ent5;ent9", other ids skipped) that the recipient may
+    ''' view, with their download links; a listed collection gives the documents in it. Returns ""
+    ''' when sent.
     ''' </summary>
     Public Shared Function MailEntries(PortalId As Integer, Nodes As String, Sender As DotNetNuke.Entities.Users.UserInfo, Recipient As DotNetNuke.Entities.Users.UserInfo) As String
       If Recipient.Email = "" Then Return "No e-mail address to send to."
@@ -121,7 +122,11 @@ Namespace Welnovel.DNN.Modules.DMX.Entities.Entries
         If Not node.Trim.StartsWith("ent") OrElse Not Integer.TryParse(node.Trim.Substring(3), id) Then Continue For
         Dim entry As EntryInfo = EntriesController.GetEntry(PortalId, id)
         If entry Is Nothing OrElse Not entry.CanView(Recipient.UserID) Then Continue For
-        body.AppendLine(entry.Title & ": " & request.Url.GetLeftPart(UriPartial.Authority) & DotNetNuke.Common.Globals.ResolveUrl("~/DesktopModules/Welnovel/DMX/API/Entries/Download") & "?PortalId=" & PortalId.ToString & "&EntryId=" & id.ToString)
+        Dim documents As New List(Of EntryInfo) From {entry}
+        If entry.IsCollection Then documents = EntriesController.GetCollectionContents(PortalId, id, Recipient.UserID, False, "", False, False, False, False).FindAll(Function(e) Not e.IsCollection)
+        For Each document As EntryInfo In documents
+          body.AppendLine(document.Title & ": " & request.Url.GetLeftPart(UriPartial.Authority) & DotNetNuke.Common.Globals.ResolveUrl("~/DesktopModules/Welnovel/DMX/API/Entries/Download") & "?PortalId=" & PortalId.ToString & "&EntryId=" & document.EntryId.ToString)
+        Next
       Next
       If body.Length = 0 Then Return "No entries to send."
       Using message As New MailMessage(If(Sender.Email = "", Recipient.Email, Sender.Email), Recipient.Email, "Documents", body.ToString)

@@ -47,12 +47,12 @@ Namespace Welnovel.DNN.Modules.DMX.Data
     End Function
 
     ''' <summary>
-    ''' Entries of the portal (e) selected by WhereClause, only the rows the user may view, with
-    ''' IsCollection added.
+    ''' Entries of the portal (e) selected by WhereClause, collections and files as the flags ask,
+    ''' only the rows the user may view, with IsCollection added.
     ''' </summary>
     Public Function GetEntriesByPortal(PortalId As Integer, UserId As Integer, IncludeHidden As Boolean, Depth As Integer, FilesOnly As Boolean, IncludeCollections As Boolean, IncludeFiles As Boolean, Recursive As Boolean, IncludeDeleted As Boolean, CountOnly As Boolean, Locale As String, WhereClause As String, OrderBy As String) As IDataReader
       Dim sql As String = "SELECT " & EntriesController.Columns & " FROM DMX_Entries e " & WhereClause.Replace("{databaseOwner}", "").Replace("{objectQualifier}", "")
-      Return Filter(SqliteHelper.ExecuteTable("SELECT * FROM (" & sql & ") e WHERE e.PortalId=@p0 AND (@p1 OR e.Hidden=0)", PortalId, IncludeHidden), UserId)
+      Return Filter(SqliteHelper.ExecuteTable("SELECT * FROM (" & sql & ") e WHERE e.PortalId=@p0 AND (@p1 OR e.Hidden=0) AND (e.EntryType LIKE 'Collection%' AND @p2 OR e.EntryType NOT LIKE 'Collection%' AND @p3)", PortalId, IncludeHidden, IncludeCollections, IncludeFiles), UserId)
     End Function
 
     ''' <summary>The entries in a category that the user may view.</summary>
