@@ -35,13 +35,13 @@ Public Class File_Microsoft_Word
         ' Only a positive id is rendered, so if no converted copy exists the viewer stays empty.
         If intChildId > 0 Then
             objEntry = EntriesController.GetEntry(PortalId, intChildId)
-            Dim stmContents As New StreamReader(StorageProvider.Instance(PortalId).RetrieveFile(objEntry))
-            Dim strDocument As String = stmContents.ReadToEnd
-            ' The converted HTML is inserted as markup, so script is filtered out first, the same
-            ' way as in the HTML viewer.
-            strDocument = New PortalSecurity().InputFilter(strDocument, PortalSecurity.FilterFlag.NoScripting)
-            plhContents.Controls.Add(New LiteralControl(strDocument))
-            stmContents.Close()
+            Using stmContents As New StreamReader(StorageProvider.Instance(PortalId).RetrieveFile(objEntry))
+                Dim strDocument As String = stmContents.ReadToEnd
+                ' The converted HTML is inserted as markup, so script is filtered out first, the same
+                ' way as in the HTML viewer.
+                strDocument = New PortalSecurity().InputFilter(strDocument, PortalSecurity.FilterFlag.NoScripting)
+                plhContents.Controls.Add(New LiteralControl(strDocument))
+            End Using
         End If
     End Sub
 

@@ -149,7 +149,7 @@ Public Class ViewCollection
         Catch ex As Exception
             ' Whatever the header already rendered stays ahead of the error text, and the
             ' exception is also logged.
-            Dim lit As New LiteralControl(ex.Message)
+            Dim lit As New LiteralControl(Server.HtmlEncode(ex.Message))
             lit.RenderControl(e.Output)
             Exceptions.LogException(ex)
         End Try
@@ -185,8 +185,9 @@ Public Class ViewCollection
                     Dim emsg As New HtmlControls.HtmlGenericControl("p")
                     ' InnerText encodes again on render, so decoding first keeps entities in the
                     ' resource text from being encoded twice.
-                    emsg.InnerText = Server.HtmlDecode(String.Format(Localization.GetString("Error", LocalResourceFile), ex.Message, ex.StackTrace))
+                    emsg.InnerText = Server.HtmlDecode(String.Format(Localization.GetString("Error", LocalResourceFile), ex.Message))
                     emsg.RenderControl(e.Output)
+                    Exceptions.LogException(ex)
                 End Try
         End Select
     End Sub

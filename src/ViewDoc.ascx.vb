@@ -63,7 +63,7 @@ Public Class ViewDoc
             Dim ctlPath As String = ResolveUrl("~/DesktopModules/Welnovel/DMX/Addons/DocView/Viewers/" & entry.EntryType & ".ascx")
             If Not File.Exists(Server.MapPath(ctlPath)) Then ctlPath = ResolveUrl("~/DesktopModules/Welnovel/DMX/Addons/DocView/Viewers/File.Unknown.ascx")
             ' CType throws if the viewer does not inherit ViewerBase. Like any failure here it is
-            ' swallowed, and the contents placeholder gets nothing.
+            ' logged and shown in place of the module's content.
             Dim ctl As ViewerBase = CType(LoadControl(ctlPath), ViewerBase)
             With ctl
                 .RequestedEntry = entry
@@ -76,7 +76,9 @@ Public Class ViewDoc
             plhContents.Controls.Add(ctl)
 
         Catch exc As Exception    'Module failed to load
-
+            ctlHeader.Visible = False
+            ctlBreadCrumbs.Visible = False
+            DotNetNuke.Services.Exceptions.Exceptions.ProcessModuleLoadException(Me, exc)
         End Try
     End Sub
 #End Region

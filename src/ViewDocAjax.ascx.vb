@@ -98,6 +98,8 @@ Partial Class ViewDocAjax
             End With
             detailsControl.RenderControl(e.Output)
         Catch ex As Exception
+            e.Output.Write(Server.HtmlEncode(ex.Message))
+            DotNetNuke.Services.Exceptions.Exceptions.LogException(ex)
         End Try
     End Sub
 
@@ -133,8 +135,9 @@ Partial Class ViewDocAjax
                     Dim objParagraph As New HtmlControls.HtmlGenericControl("p")
                     ' A failure is reported in the same paragraph form instead of ending the
                     ' callback.
-                    objParagraph.InnerText = Server.HtmlDecode(String.Format(Localization.GetString("Error", LocalResourceFile), ex.Message, ex.StackTrace))
+                    objParagraph.InnerText = Server.HtmlDecode(String.Format(Localization.GetString("Error", LocalResourceFile), ex.Message))
                     objParagraph.RenderControl(e.Output)
+                    DotNetNuke.Services.Exceptions.Exceptions.LogException(ex)
                 End Try
         End Select
     End Sub

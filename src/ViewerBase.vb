@@ -4,7 +4,7 @@ Imports DotNetNuke.Common.Globals
 
 ''' <summary>
 ''' Base class for viewers. It loads and renders the entry once, then serves the HTML from cache,
-''' keyed by entry and culture, for CacheTime seconds.
+''' keyed by module, entry and culture, for CacheTime seconds.
 ''' </summary>
 Public MustInherit Class ViewerBase
     Inherits Welnovel.DNN.Modules.DMX.UI.ModuleBase
@@ -174,10 +174,12 @@ Public MustInherit Class ViewerBase
     End Sub
 
     Public Overridable Function CacheKey() As String
-        ' Example key: "EntryView:42:en-US". The culture gives each language its own copy. The key
-        ' has no module or user in it, so these share one cached copy.
+        ' Example key: "EntryView:7:42:en-US" for module 7. The module keeps its settings apart and
+        ' the culture gives each language its own copy. The key has no user in it, so users share
+        ' one cached copy.
         If _cacheKey = "" Then
             _cacheKey = "EntryView:"
+            _cacheKey &= ModuleId.ToString & ":"
             _cacheKey &= EntryId.ToString & ":"
             _cacheKey &= System.Threading.Thread.CurrentThread.CurrentCulture.ToString
         End If
@@ -186,10 +188,10 @@ Public MustInherit Class ViewerBase
 
     Public Function IconHtml(ByVal icon As String) As String
         ' Only a slash after the first character counts as a path, for example "icons/a.png",
-        ' which gets ApplicationPath in front. A leading "/" goes to the CSS branch.
+        ' which gets ApplicationPath and a slash in front. A leading "/" goes to the CSS branch.
         If icon.IndexOf("/") > 0 Then
             Try
-                Return String.Format("<img src=""{0}{1}"" border=""0"" />", ApplicationPath, icon)
+                Return String.Format("<img src=""{0}/{1}"" border=""0"" />", ApplicationPath, icon)
             Catch ex As Exception
                 Return ex.Message()
             End Try

@@ -86,8 +86,8 @@ Public Class WordParser
                 .Deleted = False
                 .Title = _key
                 .EntryType = "File.Htm"
-                ' This is a character count, not a byte count.
-                .FileSize = tmpHtml.Length
+                ' The size in bytes of the file written above.
+                .FileSize = New FileInfo(_tmpPath & _key & ".htm").Length
                 .OriginalFileName = IdentificationKey
                 .Remarks = ""
                 .Hidden = True
@@ -98,11 +98,12 @@ Public Class WordParser
 
             _entryId = Entities.Entries.EntriesController.AddEntry(Collection)
 
-            ' The temp folder is removed only on success. On an exception it stays, and entries
+            ' The temp folder is removed on success, and by the catch on an exception. Entries
             ' already added remain.
             di.Delete(True)
         Catch ex As Exception
             _entryId = -1
+            If Directory.Exists(_tmpPath) Then Directory.Delete(_tmpPath, True)
         End Try
     End Sub
 

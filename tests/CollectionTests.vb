@@ -44,7 +44,7 @@ Public Class CollectionTests
     Dim details As String = browser.Callback(Tree, "DetailsCallBack", "ent4")
     Assert.Matches("^<div class=""DocViewHeader"" data-entry=""ent4"">[\s\S]*Readme</h3>[\s\S]*Read me first\.<br />", details)
     Assert.Contains("You do not have access to this document.", browser.Callback(Tree, "DetailsCallBack", "ent17"))
-    Assert.Equal("Conversion from string ""x"" to type 'Integer' is not valid.", browser.Callback(Tree, "DetailsCallBack", "entx"))
+    Assert.Equal("Conversion from string &quot;x&quot; to type &#39;Integer&#39; is not valid.", browser.Callback(Tree, "DetailsCallBack", "entx"))
   End Sub
 
   <Fact>
@@ -71,6 +71,7 @@ Public Class CollectionTests
     Assert.Contains("<li><a href=""JavaScript:DetailsCallBack.Callback('ent3');"">Archive</a></li>", listing)
     Assert.Matches("data-entry=""ent0"">\s*<h3>.*Documents</h3>", browser.Callback("/Default.aspx?tabid=3", "DetailsCallBack", "ent0"))
     Assert.Contains("You do not have access to this document.", browser.Callback("/Default.aspx?tabid=3", "DetailsCallBack", "ent17"))
+    Assert.Equal("Conversion from string &quot;x&quot; to type &#39;Integer&#39; is not valid.", browser.Callback("/Default.aspx?tabid=3", "DetailsCallBack", "entx"))
   End Sub
 
   <Fact>

@@ -36,6 +36,8 @@ Public Class SettingsTests
     Assert.Contains("<input type=""checkbox"" name=""checker_p_Cat2"" checked=""checked"" />", stored)
     Assert.Contains("<li data-id=""Cat1"" class=""DMXRootTreeNode""><a class=""expander"" href=""#"">-</a>", stored)
     Assert.Contains("<option selected=""selected"" value=""welnovel/dmx/addons/docview/viewdoc.ascx"">", stored)
+    admin.Post(Form(5, 5), stored, {"__EVENTTARGET", "cmdUpdate"}, {"Settings$FileSelect", "4"}, {"Settings$ddControlToLoad", ""})
+    Assert.Contains("<div class=""DocViewText Normal"">Read me first.", admin.Html("/Default.aspx?tabid=5"))
   End Sub
 
   <Fact>

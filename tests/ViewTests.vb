@@ -22,6 +22,9 @@ Public Class ViewTests
     Assert.Contains("<div class=""BreadCrumbs""><a href=""/Default.aspx?tabid=4&amp;EntryId=1"">Library</a> &gt; <a href=""/Default.aspx?tabid=4&amp;EntryId=4"">Readme</a></div>", page)
     Assert.Matches("<h3>.*Readme</h3>\s*<p class=""Normal"">Start here</p>\s*<a class=""CommandButton"" href=""/DesktopModules/Welnovel/DMX/API/Entries/Download\?PortalId=0&EntryId=4"">Download</a>", page)
     Assert.Contains("Read me first.<br />This is the second line &amp; &lt;b&gt;not bold&lt;/b&gt;.<br />", page)
+    Dim missing As String = ModuleHtml(New Site().Html("/Default.aspx?tabid=4&EntryId=999"))
+    Assert.Contains("<div class=""NormalRed"">Error: ", missing)
+    Assert.DoesNotContain("BreadCrumbs", missing)
   End Sub
 
   <Fact>
@@ -70,5 +73,8 @@ Public Class ViewTests
     Site.ChangeTextEntry(id, "second text")
     Assert.Contains("first text", anonymous.Html("/Default.aspx?tabid=4&EntryId=" & id))
     Assert.Contains("second text", New Site("admin").Html("/Default.aspx?tabid=4&EntryId=" & id))
+    Site.Sql("INSERT OR REPLACE INTO Modules VALUES (98, 98, 'Small pictures', 0); INSERT OR REPLACE INTO ModuleSettings VALUES (98, 'RootId', '1'), (98, 'ControlToLoad', 'welnovel/dmx/addons/docview/viewdoc.ascx'), (98, 'MaxWidth', '100')")
+    Assert.Contains("style=""height:250px;width:500px;""", anonymous.Html("/Default.aspx?tabid=4&EntryId=18"))
+    Assert.Contains("style=""height:50px;width:100px;""", anonymous.Html("/Default.aspx?tabid=98&EntryId=18"))
   End Sub
 End Class

@@ -8,6 +8,7 @@ Namespace Common
 ''' </summary>
 Public Class ModuleSettings
     Private _moduleId As Int32 = -1
+    Private _portalId As Int32 = -1
     Private _settings As Hashtable = Nothing
     Private _rootId As Int32 = 0
     Private _isCollection As Boolean = True
@@ -22,6 +23,7 @@ Public Class ModuleSettings
 
     Public Sub New(ByVal PortalId As Integer, ByVal ModuleId As Integer)
         _moduleId = ModuleId
+        _portalId = PortalId
         _settings = (New DotNetNuke.Entities.Modules.ModuleController).GetModuleSettings(ModuleId)
         ' RootId must be read before the entry lookup below, which uses it.
         _settings.ReadValue("RootId", RootId)
@@ -33,7 +35,7 @@ Public Class ModuleSettings
         _settings.ReadValue("Inclusive", Inclusive)
         _settings.ReadValue("ShowAllFolders", ShowAllFolders)
         ' Any failure here, such as no entry for RootId, leaves IsCollection at its default of
-        ' True. IsCollection is set only here, so changing RootId later does not update it.
+        ' True. SaveSettings looks it up again for a changed RootId.
         Try
             _isCollection = Entities.Entries.EntriesController.GetEntry(PortalId, RootId).IsCollection
         Catch
@@ -52,6 +54,10 @@ Public Class ModuleSettings
             .UpdateModuleSetting(_moduleId, "Inclusive", Inclusive.ToString)
             .UpdateModuleSetting(_moduleId, "ShowAllFolders", ShowAllFolders.ToString)
         End With
+        Try
+            _isCollection = Entities.Entries.EntriesController.GetEntry(_portalId, RootId).IsCollection
+        Catch
+        End Try
         ' The updated instance is put back in the cache so GetModuleSettings returns these values
         ' without rereading the stored settings.
         DotNetNuke.Common.Utilities.DataCache.SetCache(CacheKey(_moduleId), Me)
@@ -131,7 +137,9 @@ Public Class ModuleSettings
     Public Property WhereClause() As String
         Get
             If (_whereClause Is Nothing) Then
-                _whereClause = "WHERE "
+                ' The clause is built in a local, so a request reading it meanwhile never sees it
+                ' half-built.
+                Dim clause As String = "WHERE "
                 Dim temp As String = Categories.Replace(";", ",").Trim(",")
                 ' only numeric category ids go into the query
                 Dim ids As New List(Of String)
@@ -150,15 +158,16 @@ Public Class ModuleSettings
                 End If
 
                 If (temp <> "") Then
-                    _whereClause &= "((SELECT COUNT(ec.EntryId) FROM {databaseOwner}{objectQualifier}DMX_EntryCategories ec WHERE ec.EntryId=e.EntryId AND ec.CategoryId IN (" & temp & "))>=" & len.ToString
+                    clause &= "((SELECT COUNT(ec.EntryId) FROM {databaseOwner}{objectQualifier}DMX_EntryCategories ec WHERE ec.EntryId=e.EntryId AND ec.CategoryId IN (" & temp & "))>=" & len.ToString
                     ' With ShowAllFolders, folders pass the filter whatever their categories are.
                     If ShowAllFolders Then
-                        _whereClause &= " OR e.EntryType LIKE 'Collection%') AND"
+                        clause &= " OR e.EntryType LIKE 'Collection%') AND"
                     Else
-                        _whereClause &= ") AND"
+                        clause &= ") AND"
                     End If
                 End If
-                _whereClause &= " e.Deleted=0 AND e.CollectionId="
+                clause &= " e.Deleted=0 AND e.CollectionId="
+                _whereClause = clause
             End If
 
             Return _whereClause
