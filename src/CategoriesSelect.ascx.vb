@@ -21,8 +21,7 @@ Public Class CategoriesSelect
         ' same table.
         Dim view As New DataView(categoryList, "ParentId = 0", "ViewOrder, CategoryName", DataViewRowState.CurrentRows)
         For Each row As DataRowView In view
-            Dim node As ComponentArt.Web.UI.TreeViewNode = New ComponentArt.Web.UI.TreeViewNode
-            node = CreateNode(CInt(row("CategoryId")), row("CategoryName").ToString, "category-png", "DMXRootTreeNode")
+            Dim node As ComponentArt.Web.UI.TreeViewNode = CreateNode(CInt(row("CategoryId")), row("CategoryName").ToString, "category-png", "DMXRootTreeNode")
             ' The node ID "Cat" plus the id matches the posted field name "checker_p_Cat" plus the
             ' id read in UpdateNodeRecursive.
             node.ID = "Cat" & CStr(row("CategoryId")).Trim

@@ -28,10 +28,9 @@ Public Class Collection
     End Sub
 
     Public Overrides Sub LoadControls()
-        Dim dtContents As DataTable = Nothing
         ' The configured where clause is completed by appending the entry id, so
         ' Settings.WhereClause must end where an id value is expected.
-        dtContents = DotNetNuke.Common.Globals.ConvertDataReaderToDataTable(DataProvider.Instance().GetEntriesByPortal(Portal.PortalID, User.UserID, False, -1, False, True, True, False, False, False, Locale, Settings.WhereClause & EntryId.ToString, ""))
+        Dim dtContents As DataTable = DotNetNuke.Common.Globals.ConvertDataReaderToDataTable(DataProvider.Instance().GetEntriesByPortal(Portal.PortalID, User.UserID, False, -1, False, True, True, False, False, False, Locale, Settings.WhereClause & EntryId.ToString, ""))
         Dim dvContents As New DataView(dtContents)
         ' Sorting IsCollection descending places collections before files, and each group is
         ' ordered by title.

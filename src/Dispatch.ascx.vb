@@ -28,7 +28,6 @@ Public Class Dispatch
         ctl.User = User
         ctl.Query = Query
         ctl.ModuleConfiguration = ModuleConfiguration
-        ctl.Settings = Me.Settings
         ' The ID comes from the file name, for example "ViewDoc", so the child's IDs stay stable
         ' between postbacks.
         ctl.ID = Path.GetFileNameWithoutExtension(CtlToLoad)

@@ -35,7 +35,7 @@ Public MustInherit Class ModuleBase
       Dim Actions As New ModuleActionCollection
 
       ' Only host-level users get the License menu item.
-      Actions.Add(GetNextActionID, Localization.GetString("License", "DesktopModules/Welnovel/DMX/Addons/DocView/App_LocalResources/SharedResources"), "License", "", ResolveUrl("~/DesktopModules/Welnovel/DMX/images/16/box_software.png"), EditUrl("License"), False, DotNetNuke.Security.SecurityAccessLevel.Host, True, False)
+      Actions.Add(GetNextActionID, Localization.GetString("License", Globals.glbResourceFile), "License", "", ResolveUrl("~/DesktopModules/Welnovel/DMX/images/16/box_software.png"), EditUrl("License"), False, DotNetNuke.Security.SecurityAccessLevel.Host, True, False)
       Return Actions
     End Get
   End Property

@@ -78,7 +78,7 @@ Public Class ViewCollection
             ' Properties are set before CreateChildControls so the viewer builds from this entry
             ' and configuration.
             ctlHeader.CreateChildControls()
-            plhDetailsContents.Controls.Add((ctlHeader))
+            plhDetailsContents.Controls.Add(ctlHeader)
             ' Display requested entry contents
             Dim ctlPath As String = ResolveUrl("~/DesktopModules/Welnovel/DMX/Addons/DocView/Viewers/" & Query.RequestedEntry.EntryType & ".ascx")
             ' An entry type with no matching Viewers/<type>.ascx falls back to the File.Unknown
@@ -120,7 +120,7 @@ Public Class ViewCollection
             Dim entryId As Integer = CInt(Mid(e.Parameter, 4))
             Dim entry As EntryInfo = EntriesController.GetEntry(PortalId, entryId, "", True, True)
             If Not entry.CanView(UserId) Then
-                e.Output.Write(Localization.GetString("NoAccess", "DesktopModules/Welnovel/DMX/Addons/DocView/App_LocalResources/SharedResources"))
+                e.Output.Write(Localization.GetString("NoAccess", Globals.glbResourceFile))
                 Exit Sub
             End If
             ' Display requested entry header

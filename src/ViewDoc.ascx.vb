@@ -38,7 +38,7 @@ Public Class ViewDoc
             If entryId > 0 And Not entry.CanView(UserId) Then
                 ctlHeader.Visible = False
                 ctlBreadCrumbs.Visible = False
-                plhContents.Controls.Add(New LiteralControl(Localization.GetString("NoAccess", "DesktopModules/Welnovel/DMX/Addons/DocView/App_LocalResources/SharedResources")))
+                plhContents.Controls.Add(New LiteralControl(Localization.GetString("NoAccess", Globals.glbResourceFile)))
                 Exit Sub
             End If
 

@@ -65,7 +65,7 @@ Partial Class ViewDocAjax
 
             ' When access is denied, only the NoAccess text is written, with no header or viewer.
             If ID > 0 And Not objEntry.CanView(UserId) Then
-                e.Output.Write(Localization.GetString("NoAccess", "DesktopModules/Welnovel/DMX/Addons/DocView/App_LocalResources/SharedResources"))
+                e.Output.Write(Localization.GetString("NoAccess", Globals.glbResourceFile))
                 Return
             End If
 

@@ -18,7 +18,7 @@ Public Class WordParser
         Try
             Dim doc As New Document(WordStream)
 
-            _key = Globals.RandomString(10, 15, "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789")
+            _key = Globals.RandomString(10, 15, Globals.glbRegularCharacters)
             ' The random key gives each conversion its own temp folder and names the HTML file in
             ' it.
             _tmpPath = Path.Combine(TempPath, "~" & _key) & "\"
